@@ -1,0 +1,13 @@
+Public Class Application
+
+    ''' <summary>
+    ''' Creates a new AssemblyInfo for the executing assembly on every read.
+    ''' </summary>
+    Friend ReadOnly Property Info As Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
+        <Global.System.Diagnostics.DebuggerHidden()>
+        Get
+            Return New Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(Global.System.Reflection.Assembly.GetExecutingAssembly())
+        End Get
+    End Property
+
+End Class
