@@ -781,6 +781,10 @@ Public Class MainWindow
             m_ScrollInterval = m_SaveRestore.GetScrollInterval
             RestoreLastSession(m_SaveRestore.GetLastSeason)
             txtSearch.Focus()
+            Dim NewVer As String = clsUpdate.CheckUpdate()
+            If NewVer <> String.Empty Then
+                MessageBox.Show($"Version {NewVer} is available.", "EpisodeCheck", MessageBoxButton.OK, MessageBoxImage.Information)
+            End If
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
