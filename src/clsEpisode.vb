@@ -7,6 +7,6 @@ Public Class clsEpisode
     Public Watched As Boolean = False
     Public WatchDate As Date
     Public Rating As Integer
-    Public Notes As String
+    Public Notes As String = String.Empty
     Public Disc As Integer
 End Class

@@ -29,7 +29,6 @@ Public Class clsSearch
                 For i = 0 To Season.Episodes.Count - 1
                     Dim Episode = Season.Episodes(i)
                     If SearchNotes Then
-                        ' Notes must not be Nothing here, or the whole search stops with an error.
                         If Episode.Notes.ToLower.Contains(Argument.ToLower) Then
                             Found = True
                             Dim Result As New clsSearchResult

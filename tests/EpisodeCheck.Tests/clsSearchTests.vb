@@ -25,6 +25,10 @@ Public Class clsSearchTests
     <Fact>
     Public Sub SearchNotes_MatchesNotesNotTitles()
         Dim Search As New clsSearch
+        ' Imported episodes are never given notes, and this season is searched first.
+        Dim Imported As New clsSeason With {.Title = "Alias"}
+        Imported.Episodes.Add(New clsEpisode With {.Title = "Alias", .Episode = "Pilot"})
+        Seasons.Add(Imported.Title, Imported)
 
         Assert.True(Search.SearchNotes(Seasons, "pilot"))
         Dim Result As clsSearchResult = Assert.Single(Search.SearchResult)
