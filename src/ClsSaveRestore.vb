@@ -4,7 +4,7 @@ Imports Microsoft.Win32
 
 ''' <summary>
 ''' Saves seasons to EpData.xml and settings to the registry. Load must run before Save, because
-''' Load sets DataFile.
+''' Load sets DataPath.
 ''' </summary>
 Public Class ClsSaveRestore
     Public DataPath As String
@@ -14,6 +14,8 @@ Public Class ClsSaveRestore
 
     Public Sub Save(Dict As SortedDictionary(Of String, clsSeason))
         Try
+            ' The data file follows DataPath, which Settings may have changed since Load.
+            DataFile = DataPath & "EpData.xml"
             WriteDictionary(Dict)
             ' WriteDictionary handles its own errors, so the paths are stored even when the data
             ' file could not be written.
@@ -210,7 +212,7 @@ Public Class ClsSaveRestore
                 nRoot.AppendChild(nTitle)
             Next
 
-            ' Overwrites the whole file and relies on DataFile having been set by Load.
+            ' Overwrites the whole file, which Save names from DataPath.
             xDoc.Save(DataFile)
         Catch ex As Exception
             Call ShowError(ex)

@@ -37,6 +37,24 @@ Public Class ClsSaveRestoreTests
     End Sub
 
     <Fact>
+    Public Sub Save_AfterDataPathChanged_WritesToTheNewFolder()
+        Dim Seasons As New SortedDictionary(Of String, clsSeason)
+        Dim SaveRestore As New ClsSaveRestore
+        SaveRestore.Load(Seasons)
+        Seasons.Add("Wire", New clsSeason With {.Title = "Wire"})
+        Dim NewPath As String = NewTempFolder()
+        Try
+            SaveRestore.DataPath = NewPath
+            SaveRestore.Save(Seasons)
+
+            Assert.Equal({"Wire"}, LoadSeasons().Keys)
+            Assert.True(File.Exists(NewPath & "EpData.xml"))
+        Finally
+            Directory.Delete(NewPath, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Load_EpisodeWithoutDisc_HasDiscZero()
         File.WriteAllText(DataPath & "EpData.xml",
             "<EpisodeCheck><Season Title=""Wire""><Episode><Title>Pilot</Title><Watched>False</Watched>" &
