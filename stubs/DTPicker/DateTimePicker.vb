@@ -15,8 +15,10 @@ Public Class DateTimePicker
             Return m_SelectedDate
         End Get
         Set(value As Date)
-            m_SelectedDate = value
+            ' The text goes first, so that OnTextChanged's reading of it, to the second, doesn't
+            ' replace the date that was set.
             Text = value.ToString
+            m_SelectedDate = value
         End Set
     End Property
 
