@@ -390,8 +390,9 @@ Public Class MainWindow
     ''' <summary>
     ''' The season is reopened only if it still exists and has at least one unwatched episode.
     ''' Setting txtSearch.Text runs ListSeasons through TextChanged, so the list is filled before
-    ''' item 0 is selected. TextChanged also empties txtSelectedSeason, so the double-click handler
-    ''' is called afterwards to set it again.
+    ''' the season's own item is selected, as other titles that contain it may be listed before it.
+    ''' TextChanged also empties txtSelectedSeason, so the double-click handler is called afterwards
+    ''' to set it again.
     ''' </summary>
     Private Sub RestoreLastSession(SeasonName As String)
         Try
@@ -407,7 +408,7 @@ Public Class MainWindow
                 Next
                 If lastEpisode <> -1 Then
                     txtSearch.Text = SeasonName
-                    lstSeasons.SelectedIndex = 0
+                    lstSeasons.SelectedItem = lstSeasons.Items.Cast(Of TextBlock).First(Function(t) t.Tag = SeasonName)
                     lstSeasons_MouseDoubleClick(lstSeasons, Nothing)
                 End If
             End If
@@ -478,7 +479,7 @@ Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' This uses the same search-then-select-item-0 steps as RestoreLastSession, and
+    ''' This uses the same search-then-select steps as RestoreLastSession, and
     ''' txtSelectedSeason is set after the search text changes, because that change clears it.
     ''' </summary>
     Private Sub ShowRecent()
@@ -490,7 +491,7 @@ Public Class MainWindow
         If TheSeason <> String.Empty Then
             tabMain.SelectedIndex = 0
             txtSearch.Text = TheSeason
-            lstSeasons.SelectedIndex = 0
+            lstSeasons.SelectedItem = lstSeasons.Items.Cast(Of TextBlock).First(Function(t) t.Tag = TheSeason)
             txtSelectedSeason.Text = CType(lstSeasons.SelectedItem, TextBlock).Tag
             ListEpisodes()
         End If
