@@ -631,7 +631,7 @@ Public Class MainWindow
     End Sub
 
     Private Sub cmnuClearDiscs_Click(sender As Object, e As RoutedEventArgs) Handles cmnuClearDiscs.Click
-        ClearDiscNumbers(lstEpisodes.SelectedIndex)
+        If lstEpisodes.SelectedIndex >= 0 Then ClearDiscNumbers(lstEpisodes.SelectedIndex)
     End Sub
 
     Private Sub cmnuEdit_Click(sender As Object, e As RoutedEventArgs) Handles cmnuEdit.Click
