@@ -44,12 +44,13 @@ Public Class winError
   Private Sub btnEmail_Click(sender As Object, e As RoutedEventArgs) Handles btnEmail.Click
     Try
       Dim sTo As String = "errors@maker-site.example"
-      Dim sSubject As String = $"Error in {txtProgram.Text}"
-      ' %0D%0A is the URL-encoded CR LF that keeps line breaks in the mailto body.
-      Dim sBody As String = $"{txtProgram.Text} ver. {txtVersion.Text}%0D%0A" &
-        $"Time: {txtTime.Text}%0D%0A" &
-        $"OS: {txtOS.Text}%0D%0A%0D%0A" &
-        $"{txtError.Text.Replace(vbCrLf, "%0D%0A")}"
+      Dim sSubject As String = Uri.EscapeDataString($"Error in {txtProgram.Text}")
+      ' %0D%0A is the URL-encoded CR LF that keeps line breaks in the mailto body. The error text's
+      ' lines are separated by LF alone (FilterErrorText), encoded as %0A.
+      Dim sBody As String = $"{Uri.EscapeDataString(txtProgram.Text)} ver. {txtVersion.Text}%0D%0A" &
+        $"Time: {Uri.EscapeDataString(txtTime.Text)}%0D%0A" &
+        $"OS: {Uri.EscapeDataString(txtOS.Text)}%0D%0A%0D%0A" &
+        $"{Uri.EscapeDataString(txtError.Text).Replace("%0A", "%0D%0A")}"
 
       Process.Start($"mailto:{sTo}?subject={sSubject}&body={sBody}")
 
