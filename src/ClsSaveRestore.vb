@@ -91,7 +91,8 @@ Public Class ClsSaveRestore
     ''' <summary>
     ''' Expects the layout WriteDictionary produces: Season elements with a Title attribute, an
     ''' optional LastWatched attribute, optional Tags, then Episode children. Any parse failure
-    ''' shows an error and keeps the seasons read so far in Dict.
+    ''' copies the file to EpData.xml.bak, because Save overwrites it with the seasons read so far,
+    ''' and then shows an error and keeps those seasons in Dict.
     ''' </summary>
     Private Sub GetDictionary(Dict As SortedDictionary(Of String, clsSeason))
         Try
@@ -148,6 +149,7 @@ Public Class ClsSaveRestore
                 Dict.Add(Season.Title, Season)
             Next
         Catch ex As Exception
+            File.Copy(DataFile, DataFile & ".bak", True)
             Call ShowError(ex)
         End Try
 
