@@ -42,12 +42,12 @@ Public Class clsTags
 
     Friend Shared Function Add(Name As String, Color As String) As Integer
         ' The return value is set before the add, so the ID is returned even if the add fails.
-        ' NextID only advances when both dictionaries accepted the entry.
+        ' NextID only advances when the name was added. A colour left for this ID is replaced.
         Add = NextID
 
         Try
             tagDict.Add(NextID, Name)
-            colorDict.Add(NextID, Color)
+            colorDict(NextID) = Color
             NextID += 1
         Catch ex As Exception
             Call ShowError(ex)
@@ -71,12 +71,13 @@ Public Class clsTags
             tagDict = New Dictionary(Of Integer, String)
             colorDict = New Dictionary(Of Integer, String)
             regKey = Registry.CurrentUser.CreateSubKey("Software\Jane Doe\EpisodeCheck", True)
-            ' NextID comes from the registry, not from the highest loaded key. IDs stay unique
-            ' only while the registry value and the JSON files are kept together.
+            ' NextID comes from the registry, and is moved past the highest loaded key when the
+            ' registry value is behind the JSON files.
             NextID = CInt(regKey.GetValue(cNextID, 0))
 
             If File.Exists(tagDataPath) Then
                 tagDict = JsonConvert.DeserializeObject(Of Dictionary(Of Integer, String))(My.Computer.FileSystem.ReadAllText(tagDataPath))
+                If tagDict.Count > 0 Then NextID = Math.Max(NextID, tagDict.Keys.Max + 1)
             End If
 
             If File.Exists(colorDataPath) Then
