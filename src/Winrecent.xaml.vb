@@ -25,13 +25,13 @@ Public Class winRecent
 
     Private Sub winRecent_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
         ' Capped at nine because only the digit keys 1 to 9 can pick an entry.
-        Dim MoveBottomByLastSeort As Integer = 9
+        Dim MaxShown As Integer = 9
         Dim MaxSeasons As Integer
 
-        If m_RecentList.Count < MoveBottomByLastSeort Then
+        If m_RecentList.Count < MaxShown Then
             MaxSeasons = m_RecentList.Count
         Else
-            MaxSeasons = MoveBottomByLastSeort
+            MaxSeasons = MaxShown
         End If
 
         ' With an empty list the window closes straight from Loaded and SelectedSeason stays
@@ -54,12 +54,12 @@ Public Class winRecent
             SelectedSeason = String.Empty
             CloseWindow = True
         Else
-            ' Key.D0 is 34 and Key.NumPad0 is 74, so D3 (37) minus 34 gives 3. Zero is excluded,
-            ' and any other key leaves SeasonIndex at 0, which selects nothing.
+            ' The digit keys follow D0 and NumPad0 in order, so D3 minus D0 gives 3. Zero is
+            ' excluded, and any other key leaves SeasonIndex at 0, which selects nothing.
             If e.Key > Key.D0 And e.Key <= Key.D9 Then
-                SeasonIndex = e.Key - 34
+                SeasonIndex = e.Key - Key.D0
             ElseIf e.Key > Key.NumPad0 And e.Key <= Key.NumPad9 Then
-                SeasonIndex = e.Key - 74
+                SeasonIndex = e.Key - Key.NumPad0
             End If
             If SeasonIndex > 0 And SeasonIndex <= m_RecentList.Count Then
                 SelectedSeason = m_RecentList(SeasonIndex - 1)
