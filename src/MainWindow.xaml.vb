@@ -467,7 +467,7 @@ Public Class MainWindow
     ''' target come into view from below, so it ends up at the top edge of the list. Without
     ''' UpdateLayout the first scroll has not taken effect when the second one runs.
     ''' </summary>
-    Private Sub ScrollToTop2(sender As Object, e As EventArgs) Handles m_ScrollTimer.Tick
+    Private Sub m_ScrollTimer_Tick(sender As Object, e As EventArgs) Handles m_ScrollTimer.Tick
         Try
             m_ScrollTimer.Stop()
             lstEpisodes.ScrollIntoView(lstEpisodes.Items(lstEpisodes.Items.Count - 1))
@@ -483,8 +483,7 @@ Public Class MainWindow
     ''' txtSelectedSeason is set after the search text changes, because that change clears it.
     ''' </summary>
     Private Sub ShowRecent()
-        Dim n As List(Of String) = BuildRecentlyList()
-        Dim win As winRecent = New winRecent(n)
+        Dim win As winRecent = New winRecent(BuildRecentlyList())
         win.Owner = Me
         win.ShowDialog()
         Dim TheSeason As String = win.SelectedSeason
@@ -549,9 +548,8 @@ Public Class MainWindow
                     ' in the current culture's format.
                     Episode.WatchDate = txtWatchDate.Text
                 Else
-                    ' 1/1/0001 is Date.MinValue and marks an episode as never watched throughout
-                    ' the program.
-                    Episode.WatchDate = #1/1/0001#
+                    ' Date.MinValue marks an episode as never watched throughout the program.
+                    Episode.WatchDate = Date.MinValue
                 End If
                 If IsNumeric(txtDiscNo.Text) Then
                     Episode.Disc = CInt(txtDiscNo.Text)
@@ -584,7 +582,7 @@ Public Class MainWindow
         Else
             sldRating.Value = 0
             sldRating.IsEnabled = False
-            m_SelectedEpisode.WatchDate = #1/1/0001#
+            m_SelectedEpisode.WatchDate = Date.MinValue
             txtWatchDate.Text = String.Empty
         End If
     End Sub
@@ -684,7 +682,7 @@ Public Class MainWindow
                 For Each Item As ListBoxItem In lstEpisodes.SelectedItems
                     Dim Ep As clsEpisode = CType(Item.Tag, clsEpisode)
                     Ep.Watched = False
-                    Ep.WatchDate = #1/1/0001#
+                    Ep.WatchDate = Date.MinValue
                 Next
                 ListEpisodes()
             End If
@@ -809,7 +807,7 @@ Public Class MainWindow
                             Dim ep As clsEpisode = Season.Episodes(i)
                             If ep.Watched Then
                                 ep.Watched = False
-                                ep.WatchDate = #1/1/0001#
+                                ep.WatchDate = Date.MinValue
                                 Exit For
                             End If
                         Next
@@ -836,7 +834,7 @@ Public Class MainWindow
         End Try
     End Sub
 
-    Private Sub mncClearDiscNum_Click(sender As Object, e As RoutedEventArgs) Handles mncClearDiscNum.Click
+    Private Sub mnuClearDiscNum_Click(sender As Object, e As RoutedEventArgs) Handles mnuClearDiscNum.Click
         ClearDiscNumbers(0)
     End Sub
 
