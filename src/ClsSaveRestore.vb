@@ -112,7 +112,7 @@ Public Class ClsSaveRestore
                     Season.LastWatchDate = xAttr.Value
                 End If
 
-                Dim TagRoot = CType(nTitle.SelectSingleNode("Tags"), XmlElement)
+                Dim TagRoot As XmlNode = nTitle.SelectSingleNode("Tags")
 
                 If TagRoot IsNot Nothing Then
                     Dim TagList = TagRoot.SelectNodes("Tag")
@@ -187,8 +187,8 @@ Public Class ClsSaveRestore
 
                 For Each Episode As clsEpisode In Season.Episodes
                     Dim nEpisode As XmlElement = xDoc.CreateElement("Episode")
-                    Dim nTitle2 As XmlElement = xDoc.CreateElement("Title")
-                    nTitle2.InnerText = Episode.Episode
+                    Dim nEpisodeTitle As XmlElement = xDoc.CreateElement("Title")
+                    nEpisodeTitle.InnerText = Episode.Episode
                     Dim nWatched As XmlElement = xDoc.CreateElement("Watched")
                     ' Boolean, Date and Integer values are converted to text implicitly.
                     ' GetDictionary converts them back the same way.
@@ -202,7 +202,7 @@ Public Class ClsSaveRestore
                     Dim nDisc As XmlElement = xDoc.CreateElement("Disc")
                     nDisc.InnerText = Episode.Disc.ToString
 
-                    nEpisode.AppendChild(nTitle2)
+                    nEpisode.AppendChild(nEpisodeTitle)
                     nEpisode.AppendChild(nWatched)
                     nEpisode.AppendChild(nWatchDate)
                     nEpisode.AppendChild(nRating)

@@ -42,10 +42,9 @@ Public Class clsClipboardData
                 ' A divider without a Type or Caption attribute throws and ends the loop. Episodes
                 ' added before it are kept and counted.
                 If divider.Attributes("Type").Value = "Episode" Then
-                    Dim ep As String = divider.Attributes("Caption").Value
                     Dim clsEp As New clsEpisode
                     clsEp.Title = Title
-                    clsEp.Episode = ep
+                    clsEp.Episode = divider.Attributes("Caption").Value
                     Episodes.Add(clsEp)
                     EpisodeCount += 1
                 End If

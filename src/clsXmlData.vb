@@ -9,7 +9,6 @@ Public Class clsXmlData
     ''' reset even on cancel.
     ''' </summary>
     Public Function GetXmlData() As Integer
-        Dim Filename As String
         Dim EpCount As Integer = 0
 
         Try
@@ -22,8 +21,7 @@ Public Class clsXmlData
 
             ' ShowDialog returns a nullable Boolean, so both False and Nothing count as cancel.
             If ofd.ShowDialog = True Then
-                Filename = ofd.FileName
-                EpCount = GetEpisodes(Filename)
+                EpCount = GetEpisodes(ofd.FileName)
             End If
 
             ofd = Nothing
@@ -59,10 +57,10 @@ Public Class clsXmlData
 
                     For Each nEpisode As XmlNode In Episodenodes
                         If nEpisode.Attributes("Type").Value = "Episode" Then
-                            Dim EpNumber As New clsEpisode
-                            EpNumber.Title = Title
-                            EpNumber.Episode = nEpisode.Attributes("Caption").Value
-                            Episodes.Add(EpNumber)
+                            Dim Episode As New clsEpisode
+                            Episode.Title = Title
+                            Episode.Episode = nEpisode.Attributes("Caption").Value
+                            Episodes.Add(Episode)
                             EpCount += 1
                         End If
                     Next
